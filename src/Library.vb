@@ -69,6 +69,11 @@ Public Class CustomDataGridView
         End If
     End Sub
 
+    ' セルの確定（Mono では CustomDataGridViewTextBoxCell から呼ぶ）
+    Friend Sub RaiseCellParsing(ByVal e As DataGridViewCellParsingEventArgs)
+        OnCellParsing(e)
+    End Sub
+
     ' データエラー
     Private Sub CustomDataGridView_DataError(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles Me.DataError
         Dim dgv As DataGridView = DirectCast(sender, DataGridView)
@@ -80,13 +85,22 @@ Public Class CustomDataGridView
                 Dim col As CustomDataGridViewTextBoxColumn = DirectCast(dgv.Columns(c.ColumnIndex), CustomDataGridViewTextBoxColumn)
                 If col.Require = True Then
                     If c.Value Is Nothing OrElse c.Value.ToString = "" Then
-                        ' This asks once for each empty required text cell in the row. The default
-                        ' button is No, so Enter keeps the row, and answering No sets Cancel.
+                        ' This asks for each empty required text cell in the row until Yes. The
+                        ' default button is No, so Enter keeps the row, and answering No sets Cancel.
                         If MessageBox.Show("必須項目が入力されていません。" & vbCr & "削除されますが宜しいですか？", Me.Text, _
                                        MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button2) = Windows.Forms.DialogResult.No Then
                             e.Cancel = True
                         Else
-                            dgv.Rows.RemoveAt(e.RowIndex)
+                            ' The edit is cancelled first, or removing the row commits it again
+                            ' and raises this event anew. A bound row is removed from its data,
+                            ' since Mono's Rows.RemoveAt leaves the data and drops another row.
+                            dgv.CancelEdit()
+                            If dgv.DataSource Is Nothing Then
+                                dgv.Rows.RemoveAt(e.RowIndex)
+                            Else
+                                CType(dgv.BindingContext(dgv.DataSource, dgv.DataMember), CurrencyManager).RemoveAt(e.RowIndex)
+                            End If
+                            Exit For
                         End If
                     End If
                 End If
@@ -94,8 +108,8 @@ Public Class CustomDataGridView
         Next
     End Sub
 
-    ' エディット開始
-    Private Sub CustomDataGridView_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.CurrentCellDirtyStateChanged
+    ' エディット開始（Mono はチェックボックスのクリックで CurrentCellDirtyStateChanged を発生させず、CellContentClick だけを発生させる）
+    Private Sub CustomDataGridView_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.CurrentCellDirtyStateChanged, Me.CellContentClick
         Dim dgv As DataGridView = DirectCast(sender, DataGridView)
         If TypeOf dgv.CurrentCell Is DataGridViewCheckBoxCell Then
             'チェックを入れた時点で確定（エディット終了）する
@@ -250,6 +264,19 @@ Public Class CustomDataGridViewTextBoxCell
     Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs, ByVal rowIndex As Integer)
     End Sub
 
+    Public Overrides Function ParseFormattedValue(ByVal formattedValue As Object, ByVal cellStyle As DataGridViewCellStyle, ByVal formattedValueTypeConverter As System.ComponentModel.TypeConverter, ByVal valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+        ' Mono commits an edit through this function without raising CellParsing, so the grid's
+        ' CellParsing is raised here. .NET raises it itself before calling this function.
+        If Type.GetType("Mono.Runtime") IsNot Nothing AndAlso TypeOf Me.DataGridView Is CustomDataGridView Then
+            Dim e As New DataGridViewCellParsingEventArgs(RowIndex, ColumnIndex, formattedValue, ValueType, cellStyle)
+            DirectCast(Me.DataGridView, CustomDataGridView).RaiseCellParsing(e)
+            If e.ParsingApplied Then
+                Return e.Value
+            End If
+        End If
+        Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+    End Function
+
     Public Overrides ReadOnly Property EditType() As System.Type
         Get
             Return GetType(CustomDataGridViewTextBoxEditingControl)
@@ -257,6 +284,12 @@ Public Class CustomDataGridViewTextBoxCell
     End Property
 
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
+        ' Mono's DataGridViewTextBoxCell keeps its own editing control in this field and would
+        ' replace the EditType control with a plain one, so the grid's control is handed to it.
+        Dim fld As System.Reflection.FieldInfo = GetType(DataGridViewTextBoxCell).GetField("editingControl", System.Reflection.BindingFlags.NonPublic Or System.Reflection.BindingFlags.Instance)
+        If fld IsNot Nothing AndAlso TypeOf Me.DataGridView.EditingControl Is CustomDataGridViewTextBoxEditingControl Then
+            fld.SetValue(Me, Me.DataGridView.EditingControl)
+        End If
         MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
 
         ' The grid uses one shared editing control, so the column's settings are copied into it at
@@ -378,6 +411,16 @@ Public Class CustomDataGridViewTextBoxEditingControl
         MyBase.WndProc(m)
     End Sub
 
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        ' Mono pastes Ctrl+V itself and never sends WM_PASTE, so the byte-trimming paste that
+        ' WndProc would choose is run here.
+        If e.KeyData = (Keys.Control Or Keys.V) AndAlso MaxLength * 2 > _MaxByteLength AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+            Me.OnPaste(New EventArgs)
+            e.Handled = True
+        End If
+        MyBase.OnKeyDown(e)
+    End Sub
+
     Protected Overridable Sub OnChar(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         ' Control characters such as Backspace pass before both checks, so the byte limit and
         ' PermitChars never block editing keys.
@@ -403,9 +446,9 @@ Public Class CustomDataGridViewTextBoxEditingControl
     End Sub
 
     Protected Overridable Sub OnPaste(ByVal e As System.EventArgs)
-        ' クリップボードからコントロールに貼り付けるデータを取得する
+        ' クリップボードからコントロールに貼り付けるデータを取得する（Mono は Text 形式だと全角文字を ? にする）
         Dim clpbrd As IDataObject = Clipboard.GetDataObject()
-        Dim cbText As Object = clpbrd.GetData(DataFormats.Text)
+        Dim cbText As Object = clpbrd.GetData(DataFormats.UnicodeText)
         If cbText IsNot Nothing Then
             Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
             Dim sPaste As String = cbText.ToString
@@ -427,7 +470,7 @@ Public Class CustomDataGridViewTextBoxEditingControl
         End If
     End Sub
 
-    Private Shared Function HasPermitChars(ByVal chTarget As Char, ByVal chPermits() As Char) As Boolean
+    Friend Shared Function HasPermitChars(ByVal chTarget As Char, ByVal chPermits() As Char) As Boolean
         Dim ch As Char
         For Each ch In chPermits
             ' Option Compare Text makes this Char comparison case-insensitive, so permitting "a"
@@ -462,6 +505,10 @@ Public Class clsForm
     Protected Friend diSilstInfo As Dictionary(Of String, String())
 
     Private Sub clsForm_Load(sender As System.Object, e As System.EventArgs) Handles Me.Load
+        ' Read on Load, after a derived form's InitializeComponent has set its Name. The first
+        ' three characters are dropped: "frmSample" gives "Sample", and a Name shorter than three
+        ' characters throws.
+        REPID = Me.Name.Substring(3)
         InitDisp()              '画面表示設定
     End Sub
 
@@ -483,10 +530,6 @@ Public Class clsForm
         ' Overrides of InitializeForm, InitializeMenubar and InitializeToolbar run here, inside
         ' the base constructor, before any derived constructor body.
         InitializeForm()        '初期処理
-        ' Name here is the one set by this class's InitializeComponent above, so this line must
-        ' follow it. A Name set later by a derived form is not seen. The first three characters
-        ' are dropped: "clsForm" gives "Form", and a Name shorter than three characters throws.
-        REPID = Me.Name.Substring(3)
     End Sub
 
 
@@ -680,4 +723,53 @@ Public Class CustomReadOnlyTextBox
         End Set
     End Property
 
+End Class
+
+
+''' <summary>
+''' CustomTextBox
+''' </summary>
+Public Class CustomTextBox
+    Inherits TextBox
+
+    Public ReadOnly PerNum As Char() = "0123456789".ToCharArray()             ' コード・数量
+    Public ReadOnly PerTel As Char() = "0123456789-".ToCharArray()            ' 郵便番号・電話・FAX
+    Public ReadOnly PerDate As Char() = "0123456789/".ToCharArray()           ' 日付・年月
+    Public ReadOnly Per1Byte As Char() = Enumerable.Range(&H20, &H5F).Concat(Enumerable.Range(&HFF61, &H3F)).Select(Function(i) ChrW(i)).ToArray()  ' 1バイト文字（ASCII・半角カナ）
+    Public ReadOnly PerEisu As Char() = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz".ToCharArray()  ' 英数字
+    Public ReadOnly PerDec As Char() = "0123456789.-".ToCharArray()           ' 小数
+
+    Public Property PermitChars As Char()
+        Get
+            Return _PermitChars
+        End Get
+        Set(value As Char())
+            If New String(_PermitChars) <> New String(value) Then
+                _PermitChars = value
+            End If
+        End Set
+    End Property
+    Private _PermitChars As Char()
+
+    Public Property Require As Boolean
+        Get
+            Return _Require
+        End Get
+        Set(value As Boolean)
+            If _Require <> value Then
+                _Require = value
+            End If
+        End Set
+    End Property
+    Private _Require As Boolean
+
+    Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
+        ' 制御文字（Backspace など）は通す。許可文字が空なら制限しない
+        If Not Char.IsControl(e.KeyChar) AndAlso _PermitChars IsNot Nothing AndAlso _PermitChars.Length > 0 Then
+            If Not CustomDataGridViewTextBoxEditingControl.HasPermitChars(e.KeyChar, _PermitChars) Then
+                e.Handled = True
+            End If
+        End If
+        MyBase.OnKeyPress(e)
+    End Sub
 End Class
