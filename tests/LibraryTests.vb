@@ -247,6 +247,7 @@ Public Class LibraryTests
             Dim info = FileVersionInfo.GetVersionInfo(GetType(wndVersion).Assembly.Location)
             Assert.Equal("clsLibrary", v.Controls("lblSysName").Text)
             Assert.Equal(info.ProductVersion, v.Controls("lblVersion").Text)
+            Assert.Equal("Copyright © 2016 by Sample Works Co., Ltd.", info.LegalCopyright)
             Assert.Equal(info.LegalCopyright, v.Controls("lblCopyright").Text)
             Assert.NotNull(DirectCast(v.Controls("PictureBox1"), PictureBox).Image)
         End Using
