@@ -398,12 +398,12 @@ Public Class CustomDataGridViewTextBoxEditingControl
                     Return
                 End If
             Case &H302  'WM_PASTE
-                ' Paste is handled here only when MaxLength characters could exceed the byte
-                ' limit, counting each character as at most two bytes. With MaxLength 10 and
-                ' MaxByteLength 10, 20 > 10, so the byte-trimming paste runs. With MaxByteLength
-                ' 20 the base paste is used, and MaxLength alone keeps the text within the byte
-                ' limit.
-                If MaxLength * 2 > _MaxByteLength Then   '**Unicode固定
+                ' Paste is handled here when PermitChars is on, or when MaxLength characters could
+                ' exceed the byte limit, counting each character as at most two bytes. With
+                ' MaxLength 10 and MaxByteLength 10, 20 > 10, so the byte-trimming paste runs. With
+                ' MaxByteLength 20 the base paste is used, and MaxLength alone keeps the text
+                ' within the byte limit.
+                If MaxLength * 2 > _MaxByteLength OrElse _PermitCharsOn Then   '**Unicode固定
                     Me.OnPaste(New EventArgs)
                     Return
                 End If
@@ -414,7 +414,7 @@ Public Class CustomDataGridViewTextBoxEditingControl
     Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
         ' Mono pastes Ctrl+V itself and never sends WM_PASTE, so the byte-trimming paste that
         ' WndProc would choose is run here.
-        If e.KeyData = (Keys.Control Or Keys.V) AndAlso MaxLength * 2 > _MaxByteLength AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+        If e.KeyData = (Keys.Control Or Keys.V) AndAlso (MaxLength * 2 > _MaxByteLength OrElse _PermitCharsOn) AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
             Me.OnPaste(New EventArgs)
             e.Handled = True
         End If
@@ -452,14 +452,22 @@ Public Class CustomDataGridViewTextBoxEditingControl
         If cbText IsNot Nothing Then
             Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding("Shift_JIS")
             Dim sPaste As String = cbText.ToString
+            ' 許可されていない文字は貼り付けない
+            If _PermitCharsOn Then
+                Dim sPermit As String = ""
+                For Each ch As Char In sPaste
+                    If HasPermitChars(ch, _PermitChars) Then sPermit &= ch
+                Next
+                sPaste = sPermit
+            End If
 
             ' 現在のバイト数を調べる
             Dim cText As Integer = enc.GetByteCount(Me.Text)
             Dim cPaste As Integer = enc.GetByteCount(sPaste)
             Dim cSel As Integer = enc.GetByteCount(Me.SelectedText)
 
-            ' 貼り付けることにより文字が溢れる場合はカットする
-            Dim c As Integer = _MaxByteLength - (cText - cSel)
+            ' 貼り付けることにより文字が溢れる場合はカットする（MaxByteLength が 0 以下なら制限しない）
+            Dim c As Integer = If(_MaxByteLength > 0, _MaxByteLength - (cText - cSel), cPaste)
             If c > 0 Then
                 If c >= cPaste Then
                     Me.SelectedText = sPaste
@@ -771,5 +779,23 @@ Public Class CustomTextBox
             End If
         End If
         MyBase.OnKeyPress(e)
+    End Sub
+
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        ' 貼り付け（WM_PASTE）も許可文字だけにする
+        If m.Msg = &H302 AndAlso _PermitChars IsNot Nothing AndAlso _PermitChars.Length > 0 Then
+            Me.SelectedText = New String(Clipboard.GetText().Where(Function(ch) CustomDataGridViewTextBoxEditingControl.HasPermitChars(ch, _PermitChars)).ToArray())
+            Return
+        End If
+        MyBase.WndProc(m)
+    End Sub
+
+    Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
+        ' Mono は Ctrl+V で WM_PASTE を送らずに貼り付けるので、ここで WM_PASTE と同じ処理をする
+        If e.KeyData = (Keys.Control Or Keys.V) AndAlso _PermitChars IsNot Nothing AndAlso _PermitChars.Length > 0 AndAlso Type.GetType("Mono.Runtime") IsNot Nothing Then
+            Me.WndProc(Message.Create(Me.Handle, &H302, IntPtr.Zero, IntPtr.Zero))
+            e.Handled = True
+        End If
+        MyBase.OnKeyDown(e)
     End Sub
 End Class

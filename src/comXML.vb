@@ -18,7 +18,7 @@ Public Class comXML
             ' ノードリスト取得
             For Each node As XmlNode In nl(0).ChildNodes
                 ' 戻り値へ設定
-                oustatus.Add(node.Name, node.InnerXml)
+                oustatus.Add(node.Name, node.InnerText)
             Next
 
             ReadXML = oustatus
@@ -47,7 +47,7 @@ Public Class comXML
             ' the lookup throws before saving.
             For Each rNode As XmlNode In nodeList(0).ChildNodes
                 '書きこみ
-                rNode.InnerXml = inValue.Item(rNode.Name)
+                rNode.InnerText = inValue.Item(rNode.Name)
             Next
 
         Else

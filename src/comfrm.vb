@@ -49,7 +49,7 @@ Public Class comfrm
                 CType(ctl, TextBoxBase).Modified = False
             ElseIf TypeOf ctl Is Label Then
                 ' Option Compare Text makes this match "txt" in any case.
-                If ctl.Name.Substring(0, 3) = "txt" Then
+                If ctl.Name Like "txt*" Then
                     ctl.Text = String.Empty
                 End If
             End If

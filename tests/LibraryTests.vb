@@ -45,6 +45,9 @@ Public Class LibraryTests
         Public Sub ClickContent(col As Integer, row As Integer)
             OnCellContentClick(New DataGridViewCellEventArgs(col, row))
         End Sub
+        Public Sub RaiseDataError(row As Integer)
+            OnDataError(False, New DataGridViewDataErrorEventArgs(New NoNullAllowedException, 0, row, DataGridViewDataErrorContexts.Commit))
+        End Sub
     End Class
 
     Private Shared ReadOnly NonPublic As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
@@ -112,6 +115,9 @@ Public Class LibraryTests
             Assert.Equal("0-", f.txtSHTL.Text)
             TypeText(f.txtMEMO, "a1")
             Assert.Equal("a1", f.txtMEMO.Text)
+            Clipboard.SetText("a1-")
+            GetType(Control).GetMethod("OnKeyDown", NonPublic).Invoke(f.txtSHTL, {New KeyEventArgs(Keys.Control Or Keys.V)})
+            Assert.Equal("0-1-", f.txtSHTL.Text)
         End Using
     End Sub
 
@@ -202,6 +208,13 @@ Public Class LibraryTests
             GetType(Control).GetMethod("OnKeyDown", NonPublic).Invoke(f.dgv.EditingControl, {New KeyEventArgs(Keys.Control Or Keys.V)})
             Assert.Equal("いう", f.dgv.EditingControl.Text)
 
+            f.dgv.CurrentCell = f.dgv(0, 0)
+            f.dgv.BeginEdit(True)
+            Clipboard.SetText("1a2")
+            GetType(Control).GetMethod("OnKeyDown", NonPublic).Invoke(f.dgv.EditingControl, {New KeyEventArgs(Keys.Control Or Keys.V)})
+            Assert.Equal("12", f.dgv.EditingControl.Text)
+            f.dgv.CancelEdit()
+
             f.dgv.CurrentCell = f.dgv(3, 0)
             f.dgv.BeginEdit(True)
             f.dgv.EditingControl.Text = "1234.5"
@@ -221,6 +234,30 @@ Public Class LibraryTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Grid_YesRemovesOnlyTheRowWithEmptyRequiredCells()
+        Using f As New frmTest
+            Dim dt = OpenGrid(f)
+            DirectCast(f.dgv.Columns("nameNM"), CustomDataGridViewTextBoxColumn).Require = True
+            dt.Rows(0)("codeCD") = ""
+            dt.Rows(0)("nameNM") = ""
+            dt.Rows.Add("00002", "b", 2D, 1D, "", False)
+            ' 問い合わせ（MessageBox）が開いたら「はい」と答える
+            Dim asked As Integer = 0
+            Dim answer As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler answer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms.Cast(Of Form).Where(Function(x) x IsNot f).ToArray()
+                                            asked += 1
+                                            box.DialogResult = DialogResult.Yes
+                                        Next
+                                    End Sub
+            f.dgv.RaiseDataError(0)
+            answer.Dispose()
+            Assert.Equal(1, asked)
+            Assert.Equal({"00002"}, dt.Rows.Cast(Of DataRow).Select(Function(r) r("codeCD")))
+        End Using
+    End Sub
+
     ' 6. comXML
     <Fact>
     Public Sub ComXML_ReadsASectionWritesItAndAddsAMissingOne()
@@ -228,10 +265,10 @@ Public Class LibraryTests
         Try
             IO.File.WriteAllText(path, "<settings><Test><txtSHCD>1</txtSHCD><txtSHTL>2</txtSHTL></Test></settings>")
             Assert.Equal("2", comXML.ReadXML(path, "settings/Test")("txtSHTL"))
-            comXML.WriteXML(path, "settings", "Test", New Dictionary(Of String, String) From {{"txtSHCD", "3"}, {"txtSHTL", "4"}})
+            comXML.WriteXML(path, "settings", "Test", New Dictionary(Of String, String) From {{"txtSHCD", "3"}, {"txtSHTL", "4&<5>"}})
             comXML.WriteXML(path, "settings", "Other", New Dictionary(Of String, String) From {{"txtMEMO", "5"}})
             Assert.Equal({"txtSHCD", "txtSHTL"}, comXML.ReadXML(path, "settings/Test").Keys)
-            Assert.Equal("4", comXML.ReadXML(path, "settings/Test")("txtSHTL"))
+            Assert.Equal("4&<5>", comXML.ReadXML(path, "settings/Test")("txtSHTL"))
             Assert.Equal("5", comXML.ReadXML(path, "settings/Other")("txtMEMO"))
             Assert.Empty(comXML.ReadXML(path, "settings/Missing"))
         Finally
