@@ -454,11 +454,7 @@ Public Class CustomDataGridViewTextBoxEditingControl
             Dim sPaste As String = cbText.ToString
             ' 許可されていない文字は貼り付けない
             If _PermitCharsOn Then
-                Dim sPermit As String = ""
-                For Each ch As Char In sPaste
-                    If HasPermitChars(ch, _PermitChars) Then sPermit &= ch
-                Next
-                sPaste = sPermit
+                sPaste = New String(sPaste.Where(Function(ch) HasPermitChars(ch, _PermitChars)).ToArray())
             End If
 
             ' 現在のバイト数を調べる
