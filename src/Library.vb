@@ -7,7 +7,7 @@ Public Class CustomButton
     Inherits Button
 
     Public Sub New()
-        BackColor = Color.FromArgb(CInt(Byte.Parse("182")), CInt(Byte.Parse("196")), CInt(Byte.Parse("84")))
+        BackColor = Color.FromArgb(182, 196, 84)
         Font = New Font("Microsoft Sans Serif", 12.0!, FontStyle.Bold)
         ForeColor = System.Drawing.Color.White
         ' BackColor only shows when UseVisualStyleBackColor is off.
@@ -583,14 +583,14 @@ Public Class CustomTitleLabel
     Private _Autosize As Boolean
 
     Public Sub New()
-        BackColor = Color.FromArgb(CInt(Byte.Parse("217")), CInt(Byte.Parse("163")), CInt(Byte.Parse("038")))
+        BackColor = Color.FromArgb(217, 163, 38)
         Font = New Font("Microsoft Sans Serif", 9.0!, FontStyle.Regular)
         ForeColor = System.Drawing.Color.White
         Padding = New Padding(4, 0, 4, 0)
         Size = New Size(79, 19)
         TextAlign = System.Drawing.ContentAlignment.MiddleCenter
         Font = New Font("MS UI Gothic", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        BackColor = Color.FromArgb(CInt(Byte.Parse("217")), CInt(Byte.Parse("163")), CInt(Byte.Parse("038")))
+        BackColor = Color.FromArgb(217, 163, 38)
         BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         _Autosize = False
     End Sub
@@ -662,10 +662,10 @@ Public Class CustomProgressBar
             Const Margin As Integer = 1
             ' This is the position as a fraction of the range. With Minimum 0, Maximum 200 and
             ' Value 50, rate is 0.25.
-            Dim rate As Double = CDbl((Value - Minimum)) / CDbl((Maximum - Minimum))
+            Dim rate As Double = (Value - Minimum) / (Maximum - Minimum)
             ' With a client width of 100, (100 - 2) * 0.25 = 24.5, which rounds to 24 on
             ' assignment under banker's rounding.
-            Dim w As Integer = CInt(ClientSize.Width - Margin * 2) * rate
+            Dim w As Integer = (ClientSize.Width - Margin * 2) * rate
             Dim h As Integer = ClientSize.Height - Margin * 2
             Dim sr As New Rectangle(Margin, Margin, w, h)
             ProgressBarRenderer.DrawHorizontalChunks(e.Graphics, sr)
@@ -683,7 +683,7 @@ Public Class CustomProgressBar
         MyBase.WndProc(m)
         ' The base paints first, so the percentage is drawn on top of the bar.
         If Not ProgressBarRenderer.IsSupported AndAlso m.Msg = WM_PAINT Then
-            Dim rate As Double = CDbl((Value - Minimum)) / CDbl((Maximum - Minimum))
+            Dim rate As Double = (Value - Minimum) / (Maximum - Minimum)
             ' Here CInt rounds, so 99.6% shows 100%.
             Dim progBarText As String = String.Format("{0}%", CInt(rate * 100))
             Dim tff As TextFormatFlags = TextFormatFlags.VerticalCenter Or TextFormatFlags.SingleLine Or TextFormatFlags.HorizontalCenter

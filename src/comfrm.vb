@@ -8,8 +8,6 @@ Public Class comfrm
     ''' Unlike Clr_TextBox, this touches only CustomTextBox and also reapplies allowed characters.
     ''' </summary>
     Public Shared Sub Set_Init(pCtl As Control)
-        Dim buf As New CustomTextBox
-
         For Each ctl As Control In pCtl.Controls
             If ctl.HasChildren = True Then
                 Call Set_Init(ctl)
@@ -24,8 +22,6 @@ Public Class comfrm
     End Sub
 
     Public Shared Sub Set_Permit(pCtl As Control)
-        Dim buf As New CustomTextBox
-
         For Each ctl As Control In pCtl.Controls
             If ctl.HasChildren = True Then
                 Call Set_Permit(ctl)
