@@ -5,7 +5,7 @@ Public Class comXML
     Public Shared Function ReadXML(ByVal inXML As String, ByVal inNode As String) As Dictionary(Of String, String)
         Dim xmlDoc As New XmlDocument()
         xmlDoc.XmlResolver = Nothing
-        Dim oustatus As New Dictionary(Of String, String) 'oustatus
+        Dim outValue As New Dictionary(Of String, String)
 
         ' ﾉｰﾄﾞﾘｽﾄ
         Dim nl As XmlNodeList
@@ -18,15 +18,15 @@ Public Class comXML
             ' ノードリスト取得
             For Each node As XmlNode In nl(0).ChildNodes
                 ' 戻り値へ設定
-                oustatus.Add(node.Name, node.InnerText)
+                outValue.Add(node.Name, node.InnerText)
             Next
 
-            ReadXML = oustatus
+            ReadXML = outValue
 
         Catch ex As Exception
             ' Any failure, including a duplicate child name, returns the pairs read so far instead
             ' of throwing.
-            ReadXML = oustatus
+            ReadXML = outValue
         End Try
     End Function
     Public Shared Sub WriteXML(ByVal inXML As String, ByVal inPNode As String, ByVal inNode As String, ByVal inValue As Dictionary(Of String, String))

@@ -1,6 +1,6 @@
 Public Class wndVersion
 
-    Private Sub frmVersion_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub wndVersion_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Version data comes from this library's own assembly, not from the host executable.
         Dim fvi As System.Diagnostics.FileVersionInfo =
             System.Diagnostics.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly().Location)
